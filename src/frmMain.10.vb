@@ -34,7 +34,7 @@ Partial Public Class frmMain
         clsCommon.CRF = txtCrf.Text
         '設定保存
 
-        With clsConfig
+        With New clsConfig
             .speed = clsCommon.SPEED
             .OWNER_DELETED_COMMENT_EFFECT = clsCommon.OWNER_DELETED_COMMENT_EFFECT
 

@@ -22,9 +22,6 @@ Imports D2DPixelFormat = SharpDX.Direct2D1.PixelFormat
 Partial Public Class frmMain
     Inherits System.Windows.Forms.Form
 
-    Private Declare Function DeleteObject Lib "gdi32.dll" (
-        ByVal hObject As IntPtr) As Boolean
-
     Private Function createDirect2DMoji(comment As clsComment, commentStr As String, commentColor As Color, bFuchidori As Boolean, fuchiColor As Color, fuchiSize As Single) As System.Windows.Media.Imaging.BitmapSource
         Try
             If comment.isGothic OrElse comment.isMincho OrElse comment.isCommentArtFont Then

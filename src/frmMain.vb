@@ -81,9 +81,10 @@ Partial Public Class frmMain
             End Using
         Next
         ' The handler looks up "commein.<simple assembly name>.dll", so an embedded library is
-        ' found only when its resource name has that exact form. The dictionary stays alive
-        ' because this lambda captures it.
-        AddHandler AppDomain.CurrentDomain.AssemblyResolve, Function(sender As Object, args As ResolveEventArgs) dlls($"commein.{New AssemblyName(args.Name).Name}.dll")
+        ' found only when its resource name has that exact form; any other name, such as a
+        ' satellite resource assembly, gets Nothing. The dictionary stays alive because this
+        ' lambda captures it.
+        AddHandler AppDomain.CurrentDomain.AssemblyResolve, Function(sender As Object, args As ResolveEventArgs) dlls.FirstOrDefault(Function(kv) kv.Key = $"commein.{New AssemblyName(args.Name).Name}.dll").Value
     End Sub
     Private Sub frmMain_Load(sender As Object, e As EventArgs) Handles MyBase.Load
 
