@@ -163,9 +163,9 @@ Partial Public Class frmMain
 
     Private Sub frmMain_DragEnter(sender As Object, e As Forms.DragEventArgs) Handles Me.DragEnter
 
-        If e.Data.GetDataPresent(DataFormats.FileDrop) Then
+        If e.Data.GetDataPresent(Forms.DataFormats.FileDrop) Then
 
-            Dim fileList = DirectCast(e.Data.GetData(DataFormats.FileDrop), String())
+            Dim fileList = DirectCast(e.Data.GetData(Forms.DataFormats.FileDrop), String())
 
             'すべてのファイルをチェック
             For Each file In fileList
@@ -187,7 +187,7 @@ Partial Public Class frmMain
 
         ' Only the first dropped file is used, and any others are ignored. DragEnter has already
         ' checked that every path is a file.
-        Dim fileList = DirectCast(e.Data.GetData(DataFormats.FileDrop), String())
+        Dim fileList = DirectCast(e.Data.GetData(Forms.DataFormats.FileDrop), String())
 
         txtSourceFilePath.Text = fileList(0)
     End Sub
