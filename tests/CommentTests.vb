@@ -13,6 +13,8 @@ Public Class CommentTests
         clsCommon.bspCommentList.Clear()
         clsCommon.replaceCommentList.Clear()
         clsCommon.reverseCommentList.Clear()
+        ' the default, which another test's frmConfig OK may have turned off
+        clsCommon.applyNicoReplace = True
         Using f As New frmMain
             CallPrivate(f, "loadCommentFile", clsCommon.commentList, commentFile)
             If clsCommon.commentList.Count > 0 Then f.commentListSort()
