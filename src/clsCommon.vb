@@ -141,6 +141,11 @@ Public Class clsCommon
         comment.isShita = False
         comment.isBig = False
         comment.isSmall = False
+        comment.isMedium = False
+        comment.IsInvisible = False
+        comment.isFull = False
+        comment.isLeft = False
+        comment.isRight = False
         comment.fixPosX = 0
         comment.fixPosY = 0
         comment.isFixPos = False

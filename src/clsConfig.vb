@@ -323,7 +323,7 @@ Public Class clsConfig
         Try
             draw_type = CInt(cElem.GetAttribute("draw_type"))
         Catch ex As Exception
-            draw_type = 0
+            draw_type = 1
         End Try
         Try
             user_name_display = CBool(cElem.GetAttribute("user_name_display"))

@@ -103,12 +103,13 @@ Partial Public Class frmMain
         End With
 
         Dim mt As System.Threading.Mutex = Nothing
+        Dim mtOwned As Boolean = False
         Try
             ' This named mutex lets config saves take turns with any other holder of the same
             ' name, including other processes. The wait below gives up after 10000 ms (10
-            ' seconds).
+            ' seconds); the save still runs, and the mutex is released only if it was taken.
             mt = New System.Threading.Mutex(False, "commein ixtara")
-            mt.WaitOne(10000)
+            mtOwned = mt.WaitOne(10000)
 
 
             clsConfig.save()
@@ -117,7 +118,7 @@ Partial Public Class frmMain
             MsgBox(ex.Message)
 
         Finally
-            If mt IsNot Nothing = True Then
+            If mtOwned Then
                 '解放
                 mt.ReleaseMutex()
             End If

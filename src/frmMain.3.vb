@@ -183,11 +183,11 @@ ReverseCheckEnd:
                                 If comment.isFixPos Then
                                     If comment.bPosCommit = False Then
                                         Try
-                                            ' Fixed positions are scaled from a 1024 px wide
+                                            ' Fixed positions are scaled from a 1024x576
                                             ' reference. bPosCommit is set even if the assignment
                                             ' throws, so it is never retried.
                                             comment.x = comment.fixPosX * (canvasWidth / 1024)
-                                            comment.y = comment.fixPosY * (canvasWidth / 576)
+                                            comment.y = comment.fixPosY * (canvasHeight / 576)
                                         Catch ex As Exception
                                         End Try
                                         comment.bPosCommit = True
@@ -276,18 +276,18 @@ ReverseCheckEnd:
                                                 comment.x = 0
                                                 comment.y = 0 + topMargin
                                                 comment.bPosCommit = True
+
+                                                '全部消し
+                                                For Each comment2 As clsComment In clsCommon.permCommentList
+                                                    If comment2 IsNot clsCommon.selectComment AndAlso comment2 IsNot mouseDownComment Then
+                                                        comment2.complete = True
+                                                    End If
+                                                Next
+
+                                                clsCommon.permCommentList.Add(comment)
                                             End If
                                             drawX = comment.x
                                             drawY = comment.y
-
-                                            '全部消し
-                                            For Each comment2 As clsComment In clsCommon.permCommentList
-                                                If comment2 IsNot clsCommon.selectComment AndAlso comment2 IsNot mouseDownComment Then
-                                                    comment2.complete = True
-                                                End If
-                                            Next
-
-                                            clsCommon.permCommentList.Add(comment)
                                         End If
                                     End If
                                 Else
@@ -640,6 +640,7 @@ ReverseCheckEnd:
             ' whatever the exit code.
             If bAbort Then
                 p.Kill()
+                p.Close()
                 Return False
             End If
 
@@ -660,7 +661,9 @@ ReverseCheckEnd:
         conve.Freeze()  '処理軽減のためにfreezeする
         ' The file is written under commentWorkFolder with the same file name as pngFilePath. If
         ' the save throws, the counter below is not incremented.
-        clsBmpConverter.Convert(conve).Save(args.commentWorkFolder & "\" & System.IO.Path.GetFileName(args.pngFilePath), System.Drawing.Imaging.ImageFormat.Png)
+        Using pngBitmap As System.Drawing.Bitmap = clsBmpConverter.Convert(conve)
+            pngBitmap.Save(args.commentWorkFolder & "\" & System.IO.Path.GetFileName(args.pngFilePath), System.Drawing.Imaging.ImageFormat.Png)
+        End Using
         If clsCommon.DELETE_WORK_FILE Then
             File.Delete(args.pngFilePath)
         End If

@@ -68,6 +68,8 @@ Partial Public Class frmMain
         For Each comment In commentList
 
             If comment.comment.StartsWith("/replace") Then
+                Dim srcCount As Integer = replaceBeforeCommentList.Count
+                Dim destCount As Integer = replaceAfetrCommentList.Count
                 Try
                     ' Parts are split on ";" and then ",". Only the text between the first and
                     ' second ":" is kept, so a value that contains ":" is cut short.
@@ -100,11 +102,12 @@ Partial Public Class frmMain
                         Next
                     Next
                     ' Entries are paired by index, so the i-th src goes with the i-th dest. If
-                    ' parsing throws, this flag keeps its previous value, but entries added before
-                    ' the error stay in the lists.
+                    ' parsing throws, this flag keeps its previous value, and the entries this
+                    ' comment added before the error are removed.
                     replaceRyakukoFlag = True
                 Catch ex As Exception
-
+                    replaceBeforeCommentList.RemoveRange(srcCount, replaceBeforeCommentList.Count - srcCount)
+                    replaceAfetrCommentList.RemoveRange(destCount, replaceAfetrCommentList.Count - destCount)
                 End Try
                 ' The /replace comment is itself skipped for replacement and for the /isWide
                 ' check.
@@ -112,7 +115,9 @@ Partial Public Class frmMain
             Else
                 If replaceRyakukoFlag Then
                     If (replaceTargetOwnerFlag AndAlso comment.fork = "1") OrElse (replaceTargetUserFlag AndAlso comment.fork <> "1") Then
-                        For i As Integer = 0 To replaceBeforeCommentList.Count - 1
+                        ' A src without a dest is skipped, and an empty src replaces nothing.
+                        For i As Integer = 0 To Math.Min(replaceBeforeCommentList.Count, replaceAfetrCommentList.Count) - 1
+                            If replaceBeforeCommentList(i).Length = 0 Then Continue For
                             comment.comment = comment.comment.Replace(replaceBeforeCommentList(i), replaceAfetrCommentList(i))
                             ' Row count is recomputed because replacements can add or remove line
                             ' feeds, and rows > 1 switches to the AA font settings.
@@ -396,6 +401,7 @@ Partial Public Class frmMain
                 svgOriginal.ShapeRendering = Svg.SvgShapeRendering.Auto
                 Dim pngBitmap As System.Drawing.Bitmap = svgOriginal.Draw(64, 64)
                 pngBitmap.Save(pngFilePath)
+                pngBitmap.Dispose()
 
             Else
                 path = YTEmojiFolder & "\" & runs.emojiId.Replace("/", "_") & ".png"

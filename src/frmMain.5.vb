@@ -41,10 +41,12 @@ Partial Public Class frmMain
                         layout.SetLineSpacing(LineSpacingMethod.Uniform, comment.fontSize, comment.fontSize * 0.9)
                     End If
 
-                    ' Trailing spaces count toward the width so they are not cropped. CInt rounds
-                    ' to the nearest pixel.
-                    Dim width As Integer = CInt(layout.Metrics.WidthIncludingTrailingWhitespace)
-                    Dim height As Integer = CInt(layout.Metrics.Height)
+                    ' Trailing spaces count toward the width so they are not cropped. An outline
+                    ' reaches half its width past the glyphs, so the text is drawn that far in
+                    ' and the size grows by it on both sides, rounded up to whole pixels.
+                    Dim margin As Single = If(bFuchidori, fuchiSize / 2, 0)
+                    Dim width As Integer = CInt(Math.Ceiling(layout.Metrics.WidthIncludingTrailingWhitespace + margin * 2))
+                    Dim height As Integer = CInt(Math.Ceiling(layout.Metrics.Height + margin * 2))
 
                     ' Unknown format and alpha mode let the target take them from the WIC bitmap
                     ' it wraps.
@@ -68,15 +70,15 @@ Partial Public Class frmMain
                                 Using fuchiBrush As New SolidColorBrush(rt, New D2DColor(fuchiColor.R / 255.0, fuchiColor.G / 255.0, fuchiColor.B / 255.0, fuchiColor.A / 255.0))
                                 Using fuchiStroke As New SolidColorBrush(rt, New D2DColor(fuchiColor.R / 255.0, fuchiColor.G / 255.0, fuchiColor.B / 255.0, fuchiColor.A / 255.0))
                                     Using renderer As New FuchiTextRenderer(d2Factory, rt, fuchiBrush, fuchiStroke, fuchiSize)
-                                        layout.Draw(renderer, 0, 0)
+                                        layout.Draw(renderer, margin, margin)
                                     End Using
                                 End Using
                                 End Using
                             End If
                             If clsCommon.DRAW_COLOR_EMOJI Then
-                                rt.DrawTextLayout(New RawVector2(0, 0), layout, brush, DrawTextOptions.EnableColorFont)
+                                rt.DrawTextLayout(New RawVector2(margin, margin), layout, brush, DrawTextOptions.EnableColorFont)
                             Else
-                                rt.DrawTextLayout(New RawVector2(0, 0), layout, brush, DrawTextOptions.None)
+                                rt.DrawTextLayout(New RawVector2(margin, margin), layout, brush, DrawTextOptions.None)
                             End If
                         End Using
 

@@ -480,13 +480,15 @@ Partial Public Class frmMain
                                 End While
 
                                 ' The .png copy is written the first time only.
-                                If File.Exists(folder & "\" & comment.userId & ".png") = False Then
-                                    Using stream As New FileStream(folder & "\" & comment.userId & ".png", FileMode.Create)
-                                        Dim encoder As PngBitmapEncoder = New PngBitmapEncoder()
-                                        encoder.Frames.Add(BitmapFrame.Create(userIconImage))
-                                        encoder.Save(stream)
-                                    End Using
-                                End If
+                                SyncLock clsCommon.syncJpengPngSave
+                                    If File.Exists(folder & "\" & comment.userId & ".png") = False Then
+                                        Using stream As New FileStream(folder & "\" & comment.userId & ".png", FileMode.Create)
+                                            Dim encoder As PngBitmapEncoder = New PngBitmapEncoder()
+                                            encoder.Frames.Add(BitmapFrame.Create(userIconImage))
+                                            encoder.Save(stream)
+                                        End Using
+                                    End If
+                                End SyncLock
 
                             Catch ex As Exception
                                 iconWidth = 0

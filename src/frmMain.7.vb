@@ -737,6 +737,8 @@ Partial Public Class frmMain
                 drawingContextForFuchi.Close()
                 drawingContextForFuchi = Nothing
 
+            Else
+                drawingContextForFuchi.Close()
             End If
 
             ' The stroke, the fill and the nickname must share this origin. Text at fuchiDistance

@@ -23,6 +23,7 @@ Partial Public Class frmMain
             End If
             If node.HasChildNodes = True Then
                 searchChatNode(node, cNode)
+                If cNode IsNot Nothing Then Exit Sub
             End If
         Next
     End Sub
@@ -608,7 +609,7 @@ Partial Public Class frmMain
                     Next
                     For Each a As String In comma_fields
                         If a.Length > 0 AndAlso IsNumeric(a) Then
-                            vote.answerPercent.Add(CStr(CInt(a) / sum))
+                            vote.answerPercent.Add(CStr(If(sum = 0, 0, CInt(a) / sum)))
                         End If
                     Next
 

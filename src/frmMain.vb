@@ -103,18 +103,19 @@ Partial Public Class frmMain
 
         'configファイル読み込み
         Dim mu As Mutex = Nothing
+        Dim muOwned As Boolean = False
         Try
             ' The named mutex is shared across processes, so several running copies read the
-            ' config one at a time. The wait lasts at most 10,000 ms, and its result is not
-            ' checked, so loading goes on after a timeout.
+            ' config one at a time. The wait lasts at most 10,000 ms. Loading goes on after a
+            ' timeout, and the mutex is then released only if it was taken.
             mu = New Mutex(False, "commein akpg")
-            mu.WaitOne(10000)
+            muOwned = mu.WaitOne(10000)
             clsConfig.load()
 
         Catch ex As Exception
             MsgBox(ex.Message)
         Finally
-            If mu IsNot Nothing Then
+            If muOwned Then
                 mu.ReleaseMutex()
             End If
         End Try

@@ -63,16 +63,19 @@ Public Class CommentTests
             "<chat vpos=""1000"" fork=""1"" mail=""@10"">@置換 foo bar 単 全</chat>" &
             "<chat vpos=""1500"" user_id=""1"">foofoo</chat>" &
             "<chat vpos=""2500"" user_id=""1"">foo</chat>" &
+            "<chat vpos=""2900"" fork=""1"">/replace(target:""user"",src:""q"",dest:)</chat>" &
             "<chat vpos=""3000"" fork=""1"">/replace(target:""user"",src:""xa"",dest:""yb"")</chat>" &
-            "<chat vpos=""3100"" user_id=""1"">xa xa</chat>" &
+            "<chat vpos=""3050"" fork=""1"">/replace(target:""user"",src:"""",dest:""zz"")</chat>" &
+            "<chat vpos=""3100"" user_id=""1"">xa xa q</chat>" &
             "<chat vpos=""3200"" fork=""1"">xa</chat>")
 
         ' @置換 covers vpos 1000 to 2000 (validTime 10 s)
         Assert.Equal("barbar", list(1).comment)
         Assert.Equal("foo", list(2).comment)
-        ' /replace with target user rewrites later user comments only
-        Assert.Equal("yb yb", list(4).comment)
-        Assert.Equal("xa", list(5).comment)
+        ' /replace with target user rewrites later user comments only; a script that fails
+        ' to parse adds nothing, and an empty src replaces nothing
+        Assert.Equal("yb yb q", list(6).comment)
+        Assert.Equal("xa", list(7).comment)
     End Sub
 
     <Fact>
@@ -100,5 +103,9 @@ Public Class CommentTests
         Assert.Equal("ab", list.Single().comment)
 
         Assert.Empty(LoadAndSort("<comment vpos=""1"">a</comment>"))
+
+        ' the first chat found, depth first, names the chat list
+        list = LoadAndSort("<a><chat vpos=""1"">x</chat></a><b><chat vpos=""2"">y</chat></b>")
+        Assert.Equal("x", list.Single().comment)
     End Sub
 End Class

@@ -1,3 +1,4 @@
+Imports System.Threading
 Imports System.Xml
 
 Public Class SettingsTests
@@ -9,7 +10,24 @@ Public Class SettingsTests
         WriteConfig(ConfigPath, "WORK_FOLDER=""/tmp/work""", "VIDEO_BIT_RATE=""""", "part_comment_count=""300""")
         Try
             Using f As New frmMain
-                f.Show()
+                ' another copy keeps the load lock past Load's 10 s wait: Load still reads the file
+                Dim held As New ManualResetEventSlim, done As New ManualResetEventSlim
+                Dim other As New Thread(Sub()
+                                            Using mu As New Mutex(False, "commein akpg")
+                                                mu.WaitOne()
+                                                held.Set()
+                                                done.Wait()
+                                                mu.ReleaseMutex()
+                                            End Using
+                                        End Sub)
+                other.Start()
+                held.Wait()
+                Try
+                    f.Show()
+                Finally
+                    done.Set()
+                    other.Join()
+                End Try
                 Assert.Equal("/tmp/work", Ctl(Of TextBox)(f, "txtWorkFolder").Text)
                 Assert.Equal(30, clsCommon.FPS)
                 Assert.Equal(300, clsCommon.PART_COMMENT_COUNT)
