@@ -42,7 +42,7 @@ Public Class clsComment
     Public deleted As String
     Public youtubeIconUrl As String
     Public youtubeStickerUrl As String
-    Public badgeImaegUrl As String
+    Public badgeImageUrl As String
     Public userIconBase64 As String
     Public headerPrimaryText As String
     Public amountText As String
@@ -52,7 +52,7 @@ Public Class clsComment
     Public isBig As Boolean
     Public isSmall As Boolean
     Public isMedium As Boolean
-    Public IsInvisible As Boolean
+    Public isInvisible As Boolean
     Public isFull As Boolean
     Public isLeft As Boolean
     Public isRight As Boolean

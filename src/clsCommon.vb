@@ -107,7 +107,7 @@ Public Class clsCommon
 
     Public Shared permCommentList As New List(Of clsComment)
 
-    Public Shared commentPlayerConfigTabIndex As Integer = 0
+    Public Shared configTabIndex As Integer = 0
 
     Public Shared OWNER_DELETED_COMMENT_EFFECT As Boolean = True
     Public Shared DANMAKU_MODE_NO_DISPLAY As Boolean = False
@@ -142,7 +142,7 @@ Public Class clsCommon
         comment.isBig = False
         comment.isSmall = False
         comment.isMedium = False
-        comment.IsInvisible = False
+        comment.isInvisible = False
         comment.isFull = False
         comment.isLeft = False
         comment.isRight = False
@@ -177,7 +177,7 @@ Public Class clsCommon
                     Case "medium"
                         comment.isMedium = True
                     Case "invisible"
-                        comment.IsInvisible = True
+                        comment.isInvisible = True
                     Case "full"
                         comment.isFull = True
                     Case "left"
@@ -354,6 +354,6 @@ Public Class clsCommon
     Public Shared syncSavePng As New Object
     Public Shared savePngCnt As Long = 0
     Public Shared syncYoutubeImageDownload As New Object
-    Public Shared syncJpengPngSave As New Object
+    Public Shared syncJpegPngSave As New Object
 
 End Class

@@ -83,14 +83,14 @@ Public Class frmConfig
         Me.Close()
     End Sub
 
-    Private Sub frmCommentPlayerConfig_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
+    Private Sub frmConfig_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
         '設定中のタブを保持しておく
-        clsCommon.commentPlayerConfigTabIndex = Me.tcMain.SelectedIndex
+        clsCommon.configTabIndex = Me.tcMain.SelectedIndex
     End Sub
 
     Private Sub frmConfig_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         '設定中のタブを復元する
-        Me.tcMain.SelectedIndex = clsCommon.commentPlayerConfigTabIndex
+        Me.tcMain.SelectedIndex = clsCommon.configTabIndex
         ' Resets any result left from an earlier showing, so only the OK and Cancel handlers
         ' decide the outcome.
         Me.DialogResult = Windows.Forms.DialogResult.None

@@ -63,13 +63,13 @@ Partial Public Class frmMain
         Dim replaceTargetOwnerFlag As Boolean = False
         Dim replaceTargetUserFlag As Boolean = False
         Dim replaceBeforeCommentList As New List(Of String)
-        Dim replaceAfetrCommentList As New List(Of String)
+        Dim replaceAfterCommentList As New List(Of String)
         Dim isWide As Boolean = False
         For Each comment In commentList
 
             If comment.comment.StartsWith("/replace") Then
                 Dim srcCount As Integer = replaceBeforeCommentList.Count
-                Dim destCount As Integer = replaceAfetrCommentList.Count
+                Dim destCount As Integer = replaceAfterCommentList.Count
                 Try
                     ' Parts are split on ";" and then ",". Only the text between the first and
                     ' second ":" is kept, so a value that contains ":" is cut short.
@@ -92,11 +92,11 @@ Partial Public Class frmMain
                             If p2.Contains("dest:") Then
                                 ' Drops the first character and the last two of the dest value, so
                                 ' a 6-character value keeps 3.
-                                replaceAfetrCommentList.Add(Split(p2, ":")(1).Substring(1, Split(p2, ":")(1).Length - 3))
+                                replaceAfterCommentList.Add(Split(p2, ":")(1).Substring(1, Split(p2, ":")(1).Length - 3))
                                 ' A literal backslash-r in dest becomes a line feed, which later
                                 ' raises the row count.
-                                If replaceAfetrCommentList(replaceAfetrCommentList.Count - 1) = "\r" Then
-                                    replaceAfetrCommentList(replaceAfetrCommentList.Count - 1) = vbLf
+                                If replaceAfterCommentList(replaceAfterCommentList.Count - 1) = "\r" Then
+                                    replaceAfterCommentList(replaceAfterCommentList.Count - 1) = vbLf
                                 End If
                             End If
                         Next
@@ -107,7 +107,7 @@ Partial Public Class frmMain
                     replaceRyakukoFlag = True
                 Catch ex As Exception
                     replaceBeforeCommentList.RemoveRange(srcCount, replaceBeforeCommentList.Count - srcCount)
-                    replaceAfetrCommentList.RemoveRange(destCount, replaceAfetrCommentList.Count - destCount)
+                    replaceAfterCommentList.RemoveRange(destCount, replaceAfterCommentList.Count - destCount)
                 End Try
                 ' The /replace comment is itself skipped for replacement and for the /isWide
                 ' check.
@@ -116,9 +116,9 @@ Partial Public Class frmMain
                 If replaceRyakukoFlag Then
                     If (replaceTargetOwnerFlag AndAlso comment.fork = "1") OrElse (replaceTargetUserFlag AndAlso comment.fork <> "1") Then
                         ' A src without a dest is skipped, and an empty src replaces nothing.
-                        For i As Integer = 0 To Math.Min(replaceBeforeCommentList.Count, replaceAfetrCommentList.Count) - 1
+                        For i As Integer = 0 To Math.Min(replaceBeforeCommentList.Count, replaceAfterCommentList.Count) - 1
                             If replaceBeforeCommentList(i).Length = 0 Then Continue For
-                            comment.comment = comment.comment.Replace(replaceBeforeCommentList(i), replaceAfetrCommentList(i))
+                            comment.comment = comment.comment.Replace(replaceBeforeCommentList(i), replaceAfterCommentList(i))
                             ' Row count is recomputed because replacements can add or remove line
                             ' feeds, and rows > 1 switches to the AA font settings.
                             comment.rows = Split(comment.comment, vbLf).Length
@@ -245,11 +245,11 @@ Partial Public Class frmMain
             Next
         End If
 
-        For Each comment In partCommentList
-            If comment.commentList.Count > 0 Then
+        For Each part In partCommentList
+            If part.commentList.Count > 0 Then
                 ' A part's start is the vpos of its first comment, which relies on the sort above.
                 ' An empty part keeps its default startVpos.
-                comment.startVpos = comment.commentList(0).vpos
+                part.startVpos = part.commentList(0).vpos
             End If
         Next
     End Sub
@@ -347,18 +347,18 @@ Partial Public Class frmMain
             '＊＊＊＊＊アプリフォルダ直下に保存する
             'ex. [アプリフォルダ]¥timeshift.xml_badgeImage¥jp_flag.png
 
-            Dim badgeImageUrl As String = comment.badgeImaegUrl
+            Dim badgeImageUrl As String = comment.badgeImageUrl
             Dim YTIconFolder As String = CONFIG_FOLDER & "\" & appFileName & "_badge_image_youtube"
             System.IO.Directory.CreateDirectory(YTIconFolder)
 
             ' The file name is the last URL segment plus ".png". For example, .../flag_x becomes
             ' flag_x.png.
-            Dim badgeIacePath As String = YTIconFolder & "\" & comment.badgeImaegUrl.Split("/"c)(comment.badgeImaegUrl.Split("/"c).Length - 1) & ".png"
-            If Not isPathInFolder(YTIconFolder, badgeIacePath) Then Exit Sub
+            Dim badgeImagePath As String = YTIconFolder & "\" & comment.badgeImageUrl.Split("/"c)(comment.badgeImageUrl.Split("/"c).Length - 1) & ".png"
+            If Not isPathInFolder(YTIconFolder, badgeImagePath) Then Exit Sub
 
             'ファイルダウンロード
             client = New System.Net.WebClient
-            client.DownloadFile(badgeImageUrl, badgeIacePath)
+            client.DownloadFile(badgeImageUrl, badgeImagePath)
 
         Catch ex As Exception
         Finally

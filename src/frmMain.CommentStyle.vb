@@ -752,7 +752,7 @@ Partial Public Class frmMain
     ''' <summary>
     ''' Browsing starts from the desktop, and the chosen folder is only copied into the text box.
     ''' </summary>
-    Private Sub btnWokFolderBrowse_Click(sender As Object, e As EventArgs) Handles btnWokFolderBrowse.Click
+    Private Sub btnWorkFolderBrowse_Click(sender As Object, e As EventArgs) Handles btnWorkFolderBrowse.Click
         'FolderBrowserDialogクラスのインスタンスを作成
         Dim fbd As New FolderBrowserDialog()
 

@@ -7,7 +7,7 @@ Partial Class frmMain
     Friend WithEvents txtSourceFilePath As System.Windows.Forms.TextBox
     Friend WithEvents btnSourceFileBrowse As System.Windows.Forms.Button
     Friend WithEvents btnStart As System.Windows.Forms.Button
-    Friend WithEvents btnWokFolderBrowse As System.Windows.Forms.Button
+    Friend WithEvents btnWorkFolderBrowse As System.Windows.Forms.Button
     Friend WithEvents txtWorkFolder As System.Windows.Forms.TextBox
     Friend WithEvents Label2 As System.Windows.Forms.Label
     Friend WithEvents btnFfmpegPathBrowse As System.Windows.Forms.Button

@@ -256,7 +256,7 @@ Partial Public Class frmMain
 
                         ' A .png copy is written once next to the cached .webp. This method itself
                         ' keeps reading the .webp.
-                        SyncLock clsCommon.syncJpengPngSave
+                        SyncLock clsCommon.syncJpegPngSave
 
                             If File.Exists(folder & "\" & comment.youtubeStickerUrl.Replace("/", "_") & ".png") = False Then
 
@@ -480,7 +480,7 @@ Partial Public Class frmMain
                                 End While
 
                                 ' The .png copy is written the first time only.
-                                SyncLock clsCommon.syncJpengPngSave
+                                SyncLock clsCommon.syncJpegPngSave
                                     If File.Exists(folder & "\" & comment.userId & ".png") = False Then
                                         Using stream As New FileStream(folder & "\" & comment.userId & ".png", FileMode.Create)
                                             Dim encoder As PngBitmapEncoder = New PngBitmapEncoder()
@@ -538,7 +538,7 @@ Partial Public Class frmMain
                                 End If
                             End While
 
-                            SyncLock clsCommon.syncJpengPngSave
+                            SyncLock clsCommon.syncJpegPngSave
 
                                 If File.Exists(folder & "\" & comment.userId & ".png") = False Then
 
@@ -568,7 +568,7 @@ Partial Public Class frmMain
 
             If clsCommon.BADGE_IMAGE_DISPLAY = True Then
 
-                If comment.badgeImaegUrl IsNot Nothing AndAlso comment.badgeImaegUrl.Length > 0 Then
+                If comment.badgeImageUrl IsNot Nothing AndAlso comment.badgeImageUrl.Length > 0 Then
 
                     Dim folder As String = clsCommon.CONFIG_FOLDER & "\" & clsCommon.appFileName & "_badge_image_youtube"
 
@@ -576,7 +576,7 @@ Partial Public Class frmMain
 
                         ' The badge file is named after the last URL segment plus ".png". For
                         ' example, "a/b/badge1" becomes "badge1.png".
-                        If File.Exists(folder & "\" & comment.badgeImaegUrl.Split("/"c)(comment.badgeImaegUrl.Split("/"c).Length - 1) & ".png") = False Then
+                        If File.Exists(folder & "\" & comment.badgeImageUrl.Split("/"c)(comment.badgeImageUrl.Split("/"c).Length - 1) & ".png") = False Then
                             Me.getBadgeImageForYoutube(comment)
                         End If
 
@@ -587,7 +587,7 @@ Partial Public Class frmMain
 
                     Try
 
-                        badgeImage = New BitmapImage(New System.Uri(folder & "\" & comment.badgeImaegUrl.Split("/"c)(comment.badgeImaegUrl.Split("/"c).Length - 1) & ".png", System.UriKind.Absolute))
+                        badgeImage = New BitmapImage(New System.Uri(folder & "\" & comment.badgeImageUrl.Split("/"c)(comment.badgeImageUrl.Split("/"c).Length - 1) & ".png", System.UriKind.Absolute))
 
                         Dim wcnt As Integer = 0
 

@@ -82,7 +82,7 @@ Partial Public Class frmMain
                         ' being drawn.
                         If comment.comment.Length = 0 Then
                             comment.complete = True
-                        ElseIf comment.IsInvisible Then
+                        ElseIf comment.isInvisible Then
                             '画面上に表示しないコメント
                             comment.complete = True
                         ElseIf comment.fork = "1" AndAlso comment.comment.StartsWith("/") Then
@@ -652,16 +652,16 @@ ReverseCheckEnd:
         Return True
     End Function
 
-    Private Sub savePigThread(state As Object)
+    Private Sub savePngThread(state As Object)
         If bAbort Then Exit Sub
         Dim args As clsSavePngArgs = state
         ' Conversion to Bgra32 happens before the GDI+ save.
-        Dim conve As New System.Windows.Media.Imaging.FormatConvertedBitmap(args.rtb, System.Windows.Media.PixelFormats.Bgra32, Nothing, 0)
+        Dim convertedBitmap As New System.Windows.Media.Imaging.FormatConvertedBitmap(args.rtb, System.Windows.Media.PixelFormats.Bgra32, Nothing, 0)
         ' Freezing also lets the bitmap be read off the thread that created it.
-        conve.Freeze()  '処理軽減のためにfreezeする
+        convertedBitmap.Freeze()  '処理軽減のためにfreezeする
         ' The file is written under commentWorkFolder with the same file name as pngFilePath. If
         ' the save throws, the counter below is not incremented.
-        Using pngBitmap As System.Drawing.Bitmap = clsBmpConverter.Convert(conve)
+        Using pngBitmap As System.Drawing.Bitmap = clsBmpConverter.Convert(convertedBitmap)
             pngBitmap.Save(args.commentWorkFolder & "\" & System.IO.Path.GetFileName(args.pngFilePath), System.Drawing.Imaging.ImageFormat.Png)
         End Using
         If clsCommon.DELETE_WORK_FILE Then

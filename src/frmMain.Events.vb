@@ -254,7 +254,7 @@ Partial Public Class frmMain
         Me.txtSourceFilePath = New System.Windows.Forms.TextBox()
         Me.btnSourceFileBrowse = New System.Windows.Forms.Button()
         Me.btnStart = New System.Windows.Forms.Button()
-        Me.btnWokFolderBrowse = New System.Windows.Forms.Button()
+        Me.btnWorkFolderBrowse = New System.Windows.Forms.Button()
         Me.txtWorkFolder = New System.Windows.Forms.TextBox()
         Me.Label2 = New System.Windows.Forms.Label()
         Me.btnFfmpegPathBrowse = New System.Windows.Forms.Button()
@@ -375,14 +375,14 @@ Partial Public Class frmMain
         Me.btnStart.Text = "合成開始"
         Me.btnStart.UseVisualStyleBackColor = True
         '
-        'btnWokFolderBrowse
+        'btnWorkFolderBrowse
         '
-        Me.btnWokFolderBrowse.Location = New System.Drawing.Point(409, 67)
-        Me.btnWokFolderBrowse.Name = "btnWokFolderBrowse"
-        Me.btnWokFolderBrowse.Size = New System.Drawing.Size(75, 23)
-        Me.btnWokFolderBrowse.TabIndex = 7
-        Me.btnWokFolderBrowse.Text = "参照"
-        Me.btnWokFolderBrowse.UseVisualStyleBackColor = True
+        Me.btnWorkFolderBrowse.Location = New System.Drawing.Point(409, 67)
+        Me.btnWorkFolderBrowse.Name = "btnWorkFolderBrowse"
+        Me.btnWorkFolderBrowse.Size = New System.Drawing.Size(75, 23)
+        Me.btnWorkFolderBrowse.TabIndex = 7
+        Me.btnWorkFolderBrowse.Text = "参照"
+        Me.btnWorkFolderBrowse.UseVisualStyleBackColor = True
         '
         'txtWorkFolder
         '
@@ -602,7 +602,7 @@ Partial Public Class frmMain
         Me.Controls.Add(Me.btnFfmpegPathBrowse)
         Me.Controls.Add(Me.txtFfmpegPath)
         Me.Controls.Add(Me.lblFfmpegPath)
-        Me.Controls.Add(Me.btnWokFolderBrowse)
+        Me.Controls.Add(Me.btnWorkFolderBrowse)
         Me.Controls.Add(Me.txtWorkFolder)
         Me.Controls.Add(Me.Label2)
         Me.Controls.Add(Me.btnStart)

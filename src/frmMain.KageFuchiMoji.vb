@@ -127,7 +127,7 @@ Partial Public Class frmMain
             End If
 
             Dim formattedText As FormattedText
-            Dim formattedTextForegound As FormattedText
+            Dim formattedTextForeground As FormattedText
             ' Paid messages and new memberships ignore the comment colour: white text over a black
             ' shadow.
             If comment.isSuperChat OrElse comment.isNewSponsor Then
@@ -140,7 +140,7 @@ Partial Public Class frmMain
                     comment.fontSize,
                     New SolidColorBrush(Colors.Black))
 
-                formattedTextForegound = New FormattedText(
+                formattedTextForeground = New FormattedText(
                     strMessage,
                     CultureInfo.CurrentCulture,
                     FlowDirection.LeftToRight,
@@ -158,7 +158,7 @@ Partial Public Class frmMain
                     comment.fontSize,
                     New SolidColorBrush(outLineColor))
 
-                formattedTextForegound = New FormattedText(
+                formattedTextForeground = New FormattedText(
                     strMessage,
                     CultureInfo.CurrentCulture,
                     FlowDirection.LeftToRight,
@@ -181,7 +181,7 @@ Partial Public Class frmMain
 
                     ' The icon is a square one text row high plus the shadow offset. Example: text
                     ' 96 high over 2 rows with offset 3 gives a 51 square.
-                    imgSize = formattedTextForegound.Height / comment.rows + kageDistance
+                    imgSize = formattedTextForeground.Height / comment.rows + kageDistance
 
                     Try
 
@@ -208,7 +208,7 @@ Partial Public Class frmMain
 
                         If IO.File.Exists(strConfDir + "\" + comment.userId + ".jpg") Then
 
-                            imgSize = formattedTextForegound.Height / comment.rows + kageDistance
+                            imgSize = formattedTextForeground.Height / comment.rows + kageDistance
 
                             Try
 
@@ -251,7 +251,7 @@ Partial Public Class frmMain
                         strConfDir = strConfDir
                         If IO.File.Exists(strConfDir + "\" + comment.userId + ".jpg") Then
 
-                            imgSize = formattedTextForegound.Height / comment.rows + kageDistance
+                            imgSize = formattedTextForeground.Height / comment.rows + kageDistance
 
                             Try
 
@@ -281,7 +281,7 @@ Partial Public Class frmMain
                             ' this same render.
                             If IO.File.Exists(strConfDir + "\" + comment.userId + ".jpg") Then
 
-                                imgSize = formattedTextForegound.Height / comment.rows + kageDistance
+                                imgSize = formattedTextForeground.Height / comment.rows + kageDistance
 
                                 Try
 
@@ -322,14 +322,14 @@ Partial Public Class frmMain
             ' the comment opacity. They start at imgSize to leave the icon area uncovered.
             If comment.isYoutubeCaption Then
 
-                drawingContext.DrawRectangle(New SolidColorBrush(Color.FromArgb(64, 0, 0, 0)), Nothing, New Rect(0 + imgSize, 0, formattedTextForegound.WidthIncludingTrailingWhitespace + kageDistance, formattedTextForegound.Height + kageDistance))
+                drawingContext.DrawRectangle(New SolidColorBrush(Color.FromArgb(64, 0, 0, 0)), Nothing, New Rect(0 + imgSize, 0, formattedTextForeground.WidthIncludingTrailingWhitespace + kageDistance, formattedTextForeground.Height + kageDistance))
 
             Else
                 If clsCommon.BACK_PANEL Then
 
                     ' Uses the comment colour at half intensity and half alpha. For example,
                     ' (200,100,50) gives (100,50,25) at alpha 128.
-                    drawingContext.DrawRoundedRectangle(New SolidColorBrush(Color.FromArgb(128, comment.colorRGB.R / 2, comment.colorRGB.G / 2, comment.colorRGB.B / 2)), Nothing, New Rect(0 + imgSize, 0, formattedTextForegound.WidthIncludingTrailingWhitespace + kageDistance, formattedTextForegound.Height + kageDistance), 5, 5)
+                    drawingContext.DrawRoundedRectangle(New SolidColorBrush(Color.FromArgb(128, comment.colorRGB.R / 2, comment.colorRGB.G / 2, comment.colorRGB.B / 2)), Nothing, New Rect(0 + imgSize, 0, formattedTextForeground.WidthIncludingTrailingWhitespace + kageDistance, formattedTextForeground.Height + kageDistance), 5, 5)
 
                 End If
 
@@ -338,7 +338,7 @@ Partial Public Class frmMain
             If clsCommon.OWNER_DELETED_COMMENT_EFFECT AndAlso comment.isDeleted Then
 
                 ' An angle of 90 runs the gradient top to bottom, from transparent to half alpha.
-                drawingContext.DrawRoundedRectangle(New LinearGradientBrush(Color.FromArgb(0, comment.colorRGB.R, comment.colorRGB.G, comment.colorRGB.B), Color.FromArgb(128, comment.colorRGB.R, comment.colorRGB.G, comment.colorRGB.B), 90), Nothing, New Rect(0 + imgSize, 0, formattedTextForegound.WidthIncludingTrailingWhitespace + kageDistance, formattedTextForegound.Height + kageDistance), 5, 5)
+                drawingContext.DrawRoundedRectangle(New LinearGradientBrush(Color.FromArgb(0, comment.colorRGB.R, comment.colorRGB.G, comment.colorRGB.B), Color.FromArgb(128, comment.colorRGB.R, comment.colorRGB.G, comment.colorRGB.B), 90), Nothing, New Rect(0 + imgSize, 0, formattedTextForeground.WidthIncludingTrailingWhitespace + kageDistance, formattedTextForeground.Height + kageDistance), 5, 5)
 
             End If
 
@@ -353,21 +353,21 @@ Partial Public Class frmMain
 
                 If comment.isSuperChat OrElse comment.isNewSponsor Then
 
-                    drawingContext.DrawRectangle(New SolidColorBrush(Color.FromArgb(64, comment.colorRGB.R, comment.colorRGB.G, comment.colorRGB.B)), Nothing, New Rect(0 + imgSize, 0, formattedTextForegound.WidthIncludingTrailingWhitespace + kageDistance, formattedTextForegound.Height + kageDistance))
-                    drawingContext.DrawRectangle(Nothing, New Pen(New SolidColorBrush(Color.FromArgb(64, comment.colorRGB.R / 2, comment.colorRGB.G / 2, comment.colorRGB.B / 2)), 1), New Rect(0 + imgSize, 0, formattedTextForegound.WidthIncludingTrailingWhitespace + kageDistance, formattedTextForegound.Height + kageDistance))
+                    drawingContext.DrawRectangle(New SolidColorBrush(Color.FromArgb(64, comment.colorRGB.R, comment.colorRGB.G, comment.colorRGB.B)), Nothing, New Rect(0 + imgSize, 0, formattedTextForeground.WidthIncludingTrailingWhitespace + kageDistance, formattedTextForeground.Height + kageDistance))
+                    drawingContext.DrawRectangle(Nothing, New Pen(New SolidColorBrush(Color.FromArgb(64, comment.colorRGB.R / 2, comment.colorRGB.G / 2, comment.colorRGB.B / 2)), 1), New Rect(0 + imgSize, 0, formattedTextForeground.WidthIncludingTrailingWhitespace + kageDistance, formattedTextForeground.Height + kageDistance))
 
                 Else
 
-                    drawingContext.DrawRectangle(New SolidColorBrush(Color.FromArgb(192, 255, 255, 255)), Nothing, New Rect(0 + imgSize, 0, formattedTextForegound.WidthIncludingTrailingWhitespace + kageDistance, formattedTextForegound.Height + kageDistance))
-                    drawingContext.DrawRectangle(Nothing, New Pen(New SolidColorBrush(Colors.DarkGray), 1), New Rect(0 + imgSize, 0, formattedTextForegound.WidthIncludingTrailingWhitespace + kageDistance, formattedTextForegound.Height + kageDistance))
+                    drawingContext.DrawRectangle(New SolidColorBrush(Color.FromArgb(192, 255, 255, 255)), Nothing, New Rect(0 + imgSize, 0, formattedTextForeground.WidthIncludingTrailingWhitespace + kageDistance, formattedTextForeground.Height + kageDistance))
+                    drawingContext.DrawRectangle(Nothing, New Pen(New SolidColorBrush(Colors.DarkGray), 1), New Rect(0 + imgSize, 0, formattedTextForeground.WidthIncludingTrailingWhitespace + kageDistance, formattedTextForeground.Height + kageDistance))
 
                 End If
 
             End If
 
             If comment.isVoteStart Then
-                drawingContext.DrawRectangle(New SolidColorBrush(Color.FromArgb(32, 0, 0, 255)), Nothing, New Rect(0 + imgSize, 0, formattedTextForegound.WidthIncludingTrailingWhitespace + kageDistance, formattedTextForegound.Height + kageDistance))
-                drawingContext.DrawRectangle(Nothing, New Pen(New SolidColorBrush(Colors.DarkGray), 1), New Rect(0 + imgSize, 0, formattedTextForegound.WidthIncludingTrailingWhitespace + kageDistance, formattedTextForegound.Height + kageDistance))
+                drawingContext.DrawRectangle(New SolidColorBrush(Color.FromArgb(32, 0, 0, 255)), Nothing, New Rect(0 + imgSize, 0, formattedTextForeground.WidthIncludingTrailingWhitespace + kageDistance, formattedTextForeground.Height + kageDistance))
+                drawingContext.DrawRectangle(Nothing, New Pen(New SolidColorBrush(Colors.DarkGray), 1), New Rect(0 + imgSize, 0, formattedTextForeground.WidthIncludingTrailingWhitespace + kageDistance, formattedTextForeground.Height + kageDistance))
             End If
 
             ' The blur applies to the whole visual, so the panels drawn into it above are softened
@@ -400,7 +400,7 @@ Partial Public Class frmMain
 
             End If
 
-            drawingContextForNickName.DrawText(formattedTextForegound, New Point(0 + imgSize, 0))
+            drawingContextForNickName.DrawText(formattedTextForeground, New Point(0 + imgSize, 0))
 
             If formattedTextNickName IsNot Nothing Then
 
@@ -417,7 +417,7 @@ Partial Public Class frmMain
 
             ' Sized to hold the icon, the text, and the shadow offset. The blurred visual is
             ' rendered first so the sharp layer lands on top.
-            Dim rtb = New RenderTargetBitmap(formattedTextForegound.WidthIncludingTrailingWhitespace + kageDistance + imgSize, formattedTextForegound.Height + kageDistance, 96.0, 96.0, PixelFormats.Pbgra32)
+            Dim rtb = New RenderTargetBitmap(formattedTextForeground.WidthIncludingTrailingWhitespace + kageDistance + imgSize, formattedTextForeground.Height + kageDistance, 96.0, 96.0, PixelFormats.Pbgra32)
             rtb.Render(drawingVisual)
             rtb.Render(drawingVisualForNickName)
             rtb.Freeze()

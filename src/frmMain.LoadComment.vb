@@ -155,7 +155,7 @@ Partial Public Class frmMain
             comment.youtubeStickerUrl = .GetAttribute("youtube_sticker_url")
 
             ' badge_image_url
-            comment.badgeImaegUrl = .GetAttribute("badge_image_url")
+            comment.badgeImageUrl = .GetAttribute("badge_image_url")
 
             ' user_icon_base64
             comment.userIconBase64 = .GetAttribute("user_icon_base64")

@@ -20,7 +20,7 @@ Partial Public Class frmMain
         Dim isAspectRatioKeep As Boolean
         Dim isVideoResolutionChangeExecFfmpeg As Boolean
         Dim videoWidth As Double
-        Dim videoHeigh As Double
+        Dim videoHeight As Double
         Dim frameBitRate As String
         Dim audioBitRate As String
         Dim args As String
@@ -111,7 +111,7 @@ Partial Public Class frmMain
                     ' The resolution must have the form WxH. A value that does not parse stops the
                     ' run before any frames are produced.
                     videoWidth = CDbl(videoResolution.Split("x")(0))
-                    videoHeigh = CDbl(videoResolution.Split("x")(1))
+                    videoHeight = CDbl(videoResolution.Split("x")(1))
 
                 Catch ex As Exception
 
@@ -244,7 +244,7 @@ Partial Public Class frmMain
 
             cnt = 0
 
-            For Each soucePngFilePath In sourceFiles
+            For Each sourcePngFilePath In sourceFiles
 
                 Me.tsslMessage.Text = "コメント描画中..." & "(" & cnt + 1 & "/" & sourceFiles.Count & ")"
                 Me.ssMain.Update()
@@ -261,7 +261,7 @@ Partial Public Class frmMain
                     '1回目
 
                     Dim loadPngArg1 As New clsLoadPngArg
-                    loadPngArg1.filePath = soucePngFilePath
+                    loadPngArg1.filePath = sourcePngFilePath
 
                     Me.loadPngFile(loadPngArg1)
 
@@ -311,10 +311,10 @@ Partial Public Class frmMain
 
                 '画像を描画
                 Dim imageWidth As Double
-                Dim imageHeigh As Double
+                Dim imageHeight As Double
 
                 imageWidth = 0
-                imageHeigh = 0
+                imageHeight = 0
 
                 ' Resizing happens either here or during ffmpeg extraction, never both, so the
                 ' size is applied once.
@@ -323,7 +323,7 @@ Partial Public Class frmMain
                     '解像度変更指定ありかつffmpeg実行をしない場合
 
                     imageWidth = CDbl(videoResolution.Split("x")(0))
-                    imageHeigh = CDbl(videoResolution.Split("x")(1))
+                    imageHeight = CDbl(videoResolution.Split("x")(1))
 
                     Dim targetImageWidth As Double
                     Dim targetImageHeight As Double
@@ -332,7 +332,7 @@ Partial Public Class frmMain
 
 
                     targetImageWidth = imageWidth
-                    targetImageHeight = imageHeigh
+                    targetImageHeight = imageHeight
 
                     x = 0
                     y = 0
@@ -342,21 +342,21 @@ Partial Public Class frmMain
                         ' This fits the frame inside the target and centres it. For example,
                         ' 1920x1080 into 1440x1080 gives a height of 1440*1080/1920 = 810 and y =
                         ' (1080-810)/2 = 135.
-                        If currPngImage.Width / currPngImage.Height < imageWidth / imageHeigh Then
+                        If currPngImage.Width / currPngImage.Height < imageWidth / imageHeight Then
 
-                            targetImageWidth = imageHeigh * (currPngImage.Width / currPngImage.Height)
+                            targetImageWidth = imageHeight * (currPngImage.Width / currPngImage.Height)
                             x = (imageWidth - targetImageWidth) / 2
 
                         Else
 
                             targetImageHeight = imageWidth * (currPngImage.Height / currPngImage.Width)
-                            y = (imageHeigh - targetImageHeight) / 2
+                            y = (imageHeight - targetImageHeight) / 2
 
                         End If
 
                         ' Black fills the bars left by the fit. Without aspect keeping, the image
                         ' is stretched to the full target instead.
-                        dc.DrawRectangle(New SolidColorBrush(System.Windows.Media.Colors.Black), Nothing, New System.Windows.Rect(0, 0, imageWidth, imageHeigh))
+                        dc.DrawRectangle(New SolidColorBrush(System.Windows.Media.Colors.Black), Nothing, New System.Windows.Rect(0, 0, imageWidth, imageHeight))
 
                     End If
 
@@ -365,14 +365,14 @@ Partial Public Class frmMain
                 Else
 
                     imageWidth = currPngImage.Width
-                    imageHeigh = currPngImage.Height
+                    imageHeight = currPngImage.Height
 
                     dc.DrawImage(currPngImage, New System.Windows.Rect(0, 0, currPngImage.Width, currPngImage.Height))
 
                 End If
 
                 'コメント描画
-                drawComment(dc, cnt, imageWidth, imageHeigh)
+                drawComment(dc, cnt, imageWidth, imageHeight)
 
                 ' The context must be closed before the visual can be rendered.
                 dc.Close()
@@ -381,7 +381,7 @@ Partial Public Class frmMain
                 'イメージ化
                 Dim rtb As New RenderTargetBitmap(
                         CInt(imageWidth),
-                        CInt(imageHeigh),
+                        CInt(imageHeight),
                         96D,
                         96D,
                         System.Windows.Media.PixelFormats.Pbgra32)
@@ -395,7 +395,7 @@ Partial Public Class frmMain
                 Dim saveArgs As New clsSavePngArgs
                 saveArgs.rtb = rtb
                 saveArgs.commentWorkFolder = commentWorkFolder
-                saveArgs.pngFilePath = soucePngFilePath
+                saveArgs.pngFilePath = sourcePngFilePath
 
                 ThreadPool.QueueUserWorkItem(waitCallbackSavePng, saveArgs)
 
@@ -496,9 +496,9 @@ PROCESS_ABORT:
                 ' and the MP4 remain.
                 System.IO.File.Delete(extractAudioFilePath)
 
-                Dim sourcePngFiles As String() = IO.Directory.GetFiles(commentWorkFolder, "image*.png", IO.SearchOption.TopDirectoryOnly)
+                Dim commentPngFiles As String() = IO.Directory.GetFiles(commentWorkFolder, "image*.png", IO.SearchOption.TopDirectoryOnly)
 
-                For Each commentPngFilePath In sourcePngFiles
+                For Each commentPngFilePath In commentPngFiles
 
                     System.IO.File.Delete(commentPngFilePath)
 

@@ -34,7 +34,7 @@ Partial Public Class frmMain
     ''' once with the form rather than for each queued item.
     ''' </summary>
     Private waitCallbackLoadPngFile As New WaitCallback(AddressOf loadPngFile)
-    Private waitCallbackSavePng As New WaitCallback(AddressOf savePigThread)
+    Private waitCallbackSavePng As New WaitCallback(AddressOf savePngThread)
     Private waitCallbackDownloadUserIconForYoutube As New WaitCallback(AddressOf downloadUserIconForYoutube)
     Private waitCallbackDownloadBadgeImageForYoutube As New WaitCallback(AddressOf downloadBadgeImageForYoutube)
     Private waitCallbackDownloadEmojiForYoutube As New WaitCallback(AddressOf downloadEmojiForYoutube)
