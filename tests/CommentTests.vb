@@ -1,5 +1,5 @@
 ''' <summary>
-''' Job 7's Mono-safe steps, in btnStart_Click's order: clear the shared lists, loadCommentFile,
+''' Start's Mono-safe steps, in btnStart_Click's order: clear the shared lists, loadCommentFile,
 ''' commentListSort.
 ''' </summary>
 Public Class CommentTests

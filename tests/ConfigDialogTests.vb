@@ -1,7 +1,7 @@
 Public Class ConfigDialogTests
 
-    ' Job 6, the part that runs without WPF: the shadow choice switches the captions, and OK
-    ' stores every field in clsCommon.
+    ' The settings dialog, the part that runs without WPF: the shadow choice switches the
+    ' captions, and OK stores every field in clsCommon.
     <Fact>
     Public Sub OkStoresTheTypedValuesInClsCommon()
         Using f As New frmConfig

@@ -1,6 +1,6 @@
 Public Class ProcessTests
 
-    ' Jobs 7 and 8 run ffmpeg through processStartWait.
+    ' Start and Abort run ffmpeg through processStartWait.
     <Fact>
     Public Sub ProcessRunsToTheEndWithItsOutputInTheLog()
         Using f As New frmMain

@@ -3,7 +3,7 @@ Imports System.Xml
 
 Public Class SettingsTests
 
-    ' Jobs 1 and 2: Load fills clsCommon and the controls from the file; Close writes the
+    ' Load fills clsCommon and the controls from the file; Close writes the
     ' controls back through clsCommon into the file and keeps the previous file as a backup.
     <Fact>
     Public Sub SettingsRoundTripThroughLoadAndClose()

@@ -3,7 +3,7 @@ Imports System.Threading
 
 Public Class WindowTests
 
-    ' Job 3: a dropped file becomes the video; a folder is refused in DragEnter.
+    ' A dropped file becomes the video; a folder is refused in DragEnter.
     <Fact>
     Public Sub DroppedFileBecomesTheVideoAndAFolderIsRefused()
         Dim folder As String = NewTempFolder()
@@ -23,7 +23,8 @@ Public Class WindowTests
         Directory.Delete(folder, True)
     End Sub
 
-    ' Job 5, under a Japanese UI culture whose satellite lookup reaches frmMain's resolve handler.
+    ' The version dialog, under a Japanese UI culture whose satellite lookup reaches frmMain's
+    ' resolve handler.
     <Fact>
     Public Sub VersionDialogShowsTheFileVersionAndEscCloses()
         Dim culture As CultureInfo = Thread.CurrentThread.CurrentUICulture
@@ -46,7 +47,7 @@ Public Class WindowTests
         End Try
     End Sub
 
-    ' Job 9: Ctrl+A in the log selects all of it.
+    ' Ctrl+A in the log selects all of it.
     <Fact>
     Public Sub CtrlASelectsTheWholeLog()
         Using f As New frmMain
